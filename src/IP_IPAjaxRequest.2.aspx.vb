@@ -270,4 +270,30 @@ Optional ByVal scCode As String = "")
         result.Append(HttpUtility.HtmlEncode(text.Substring(last)))
         Return result.ToString()
     End Function
+
+    ''' <summary>
+    ''' Writes a pick-list: an item for each row of the table that load returns, calling jsFunction
+    ''' with the values of the columns named in args (and extra, when given) and showing textColumn
+    ''' with the typed text in red. Amounts (decimal values) have decimalCount places.
+    ''' </summary>
+    Private Sub WriteList(ByVal load As Func(Of DataTable), ByVal jsFunction As String, ByVal textColumn As String, ByVal args As String, ByVal searchval As String, Optional ByVal extra As String = Nothing, <System.Runtime.CompilerServices.CallerMemberName> Optional ByVal method As String = "")
+        Dim sb As New StringBuilder
+        Try
+            Dim dt As DataTable = load()
+            If dt.Rows.Count > 0 Then sb.AppendLine("<Ul>")
+            For Each dr As DataRow In dt.Rows
+                Dim values As New List(Of String)
+                For Each col As String In args.Split(","c)
+                    values.Add(If(TypeOf dr(col) Is Decimal, CDec(dr(col)).ToString("F" & decimalCount, System.Globalization.CultureInfo.InvariantCulture), dr(col).ToString()))
+                Next
+                If extra IsNot Nothing Then values.Add(extra)
+                sb.AppendLine("<li><a href=""javascript:" & jsFunction & "('" & String.Join("','", values.Select(Function(v) HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(v)))) & "');"">" & HighlightMatch(dr(textColumn).ToString(), searchval) & "</a></li>")
+            Next
+            If dt.Rows.Count > 0 Then sb.AppendLine("</Ul>")
+            Response.Write(sb.ToString())
+        Catch ex As Exception
+            Dim GenFun As New GenFunction
+            GenFun.AddToLogFile("Method : " & method & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex)
+        End Try
+    End Sub
 End Class

@@ -1,8 +1,8 @@
 Imports System.Web.Services
 Imports System.Web.Script.Services
 Imports System.Web.Services.Protocols
-Imports Datamate.Mediware.CAS.Core
-Imports Datamate.Mediware.CAS.Domain
+Imports Cylaza.Mediware.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
 
 
 Partial Public Class IP_IPAjaxRequest

@@ -2,8 +2,8 @@ Imports System.Web
 Imports System.Linq
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
-Imports Cylaza.Sysatro.CAS.Core
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
 Imports System.Security.Cryptography
 Imports System.IO
 
