@@ -22,7 +22,7 @@ Partial Public Class IP_IPAjaxRequest
         Dim sQuery As String
         Try
             If Request.Item("CustCode") <> "" Then
-                sQuery = " CUC_NAME like '%" & sWord.ToUpper.Replace("'", "''") & "%' AND CU_CODE='" & Request.Item("CustCode").Trim.Replace("'", "''") & "')"
+                sQuery = " CUC_NAME like '%" & sWord.ToUpper.Replace("'", "''") & "%' AND CU_CODE='" & Request.Item("CustCode").Trim.Replace("'", "''") & "'"
             Else
                 sQuery = " CUC_NAME like '%" & sWord.ToUpper.Replace("'", "''") & "%'"
             End If

@@ -39,6 +39,7 @@ Partial Public Class IP_IPAjaxRequest
             If Len(Request("Type")) > 0 Then
                 BedStatusType = Request("Type")
             End If
+            objHospitalSettingsDto = objSettingsBLL.GetHospitalSettings()
             If RcCatCode.Trim.Length > 0 Then
                 ' "O" keeps occupied beds with at most one unreleased rmall allocation. "M" below
                 ' keeps beds with more than one, whatever BDC_OCCUP holds.
@@ -79,7 +80,6 @@ Partial Public Class IP_IPAjaxRequest
             Else
                 DtBedStatusDetails = objBedStatusBLL.GetBedStatus(NSCode, "", "Y", BedStatusType)
             End If
-            objHospitalSettingsDto = objSettingsBLL.GetHospitalSettings()
             ' The list runs up to one second before tomorrow, for example 23:59:59 today.
             DtIPDetails = objIPAdmissionBLL.GetIPList(Date.Today.AddDays(1).AddSeconds(-1), NSCode, "", objHospitalSettingsDto.DichargeHours, "", "BS")
             strBuilder.AppendLine("<div style='height:100%' id='DivDashBoardIP' class='LGShadow'>")

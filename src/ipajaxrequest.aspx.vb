@@ -143,7 +143,7 @@ Partial Public Class IP_IPAjaxRequest
                         IP_GetNursingStation(Request("MhCode"), Request("searchval"))
 
                     Case "IP_GetRoomType"
-                        IP_GetRoomType(Request("rcCode"), Request("MhCode"), Request("Ptno"), Request("blockedstatus"), Request("bookedroomtype"), Request("nsCode"), "searchval")
+                        IP_GetRoomType(Request("rcCode"), Request("MhCode"), Request("Ptno"), Request("blockedstatus"), Request("bookedroomtype"), Request("nsCode"), Request("searchval"))
 
                     Case "IP_GetBed"
                         IP_GetBed(Request("rcCode"), Request("nsCode"), Request("MhCode"), Request("selectionstatus"), Request("roomcatcode"), Request("blockedstatus"), Request("searchval"), Request("ptno"))
