@@ -86,7 +86,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         Public Function GetDatatableForPackage(ByVal sWord As String, Optional ByVal pkCode As String = "", Optional ByVal rcCode As String = "", Optional ByVal rtCode As String = "", Optional ByVal scCode As String = "") As DataTable
             Return DataAccess.Query("SELECT p.PK_CODE, p.PKC_DESC, COALESCE((SELECT MAX(r.PRN_AMOUNT) FROM packagerate r WHERE r.PK_CODE = p.PK_CODE" &
                 " AND (r.RC_CODE IS NULL OR r.RC_CODE = @p1) AND (r.RT_CODE IS NULL OR r.RT_CODE = @p2) AND (r.SC_CODE IS NULL OR r.SC_CODE = @p3)), p.PKN_AMOUNT) Amount," &
-                " p.PKN_AMOUNT PackAmount, p.PKN_IPSTAY pkc_ipstay FROM package p WHERE p.PKC_DESC LIKE CONCAT('%', @p0, '%') ORDER BY p.PKC_DESC", sWord, rcCode, rtCode, scCode)
+                " p.PKN_AMOUNT PackAmount, p.PKN_IPSTAY pkc_ipstay FROM ippackage p WHERE p.PKC_DESC LIKE CONCAT('%', @p0, '%') ORDER BY p.PKC_DESC", sWord, rcCode, rtCode, scCode)
         End Function
 
         Public Function GetAllScheme(ByVal sWord As String) As DataTable
