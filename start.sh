@@ -6,7 +6,6 @@ set -euo pipefail
 cd "$(dirname "$0")"
 ROOT=$PWD RUN=$PWD/db/run DATA=${DATA_DIR:-$PWD/db/data} WEB_PORT=${WEB_PORT:-8080}
 SQL="mariadb --defaults-file=$ROOT/db/mariadb.cnf --socket=$RUN/db.sock -uroot"
-export MONO_IOMAP=all
 
 stop() {
   for p in nginx fastcgi db; do

@@ -62,6 +62,14 @@ Public Class PickListTests
     <InlineData("IP_GetAdmissionCategory&sWord=category", "InsertAdmissionCategory('General Category','AC1') InsertAdmissionCategory('Private Category','AC2')")>
     <InlineData("IP_ICDSCategory&searchval=diseases", "InsertICDSCategory('Infectious diseases','IC1') InsertICDSCategory('Neoplasm diseases','IC2')")>
     <InlineData("IP_ICDSDescription&IcCode=IC1&searchval=cholera", "InsertICDSDescription('Cholera classical','A00') InsertICDSDescription('Cholera eltor','A01')")>
+    <InlineData("Ip_GetRoomTypeForBlocking&MhCode=H1&searchval=deluxe", "InsertRoomTypeForBlocking('Deluxe Room','RT1') InsertRoomTypeForBlocking('Deluxe Suite','RT2')")>
+    <InlineData("IP_AdmGetRoomType&searchval=deluxe", "InsertAdmRoomType('Deluxe Room','RT1','1500.000') InsertAdmRoomType('Deluxe Suite','RT2','2500.000')")>
+    <InlineData("IP_GetRoomType&rcCode=RC1&MhCode=H1&searchval=del", "InsertRoomType('DLX','RT1') InsertRoomType('DST','RT2')")>
+    <InlineData("IP_GetBedForBlocking&rtCode=RT1&searchval=a", "InsertBedForBlocking('A-103','B3') InsertBedForBlocking('A-109','B11') InsertBedForBlocking('A-110','B12')")>
+    <InlineData("IP_BedDetails&roomTypeCode=RT1&searchval=10", "InsertBedDetails('A-103','B3','Ward A') InsertBedDetails('A-109','B11','Ward B') InsertBedDetails('A-110','B12','Ward A')")>
+    <InlineData("IP_GetBed&nsCode=N1&MhCode=H1&selectionstatus=S1&roomcatcode=RT1&searchval=a", "InsertBed('A-103','B3','S1') InsertBed('A-110','B12','S1')")>
+    <InlineData("IP_GetNursingStation&MhCode=H1&searchval=ward", "InsertNursingStation('Ward A','N1') InsertNursingStation('Ward B','N2')")>
+    <InlineData("GetNursingStation&usCode=U1&oucode=H1&from=adm&Word=ward", "InsertNursingStation('Ward A','N1','adm') InsertNursingStation('Ward B','N2','adm')")>
     Public Sub ListAnswersTheMatchingItemsInRedAndNothingForNoMatch(ByVal query As String, ByVal items As String)
         Dim html = Page("ReqType=" & query)
         Assert.Equal(items, All(html, Calls))

@@ -53,7 +53,8 @@ Namespace Cylaza.Mediware.CAS.Domain
 
         ''' <summary>
         ''' Room types of the hospital whose text or alias holds searchval, narrowed by room category,
-        ''' booked room type and nursing station (one of its beds) when each is given.
+        ''' booked room type and nursing station (one of its beds) when each is given; ptNo,
+        ''' blockedStatus and sharedRoomType do not narrow it.
         ''' </summary>
         Public Function GetRoomType(ByVal rcCode As String, ByVal mhCode As String, ByVal ptNo As String, ByVal bookedRoomType As String, ByVal blockedStatus As String, ByVal nsCode As String, ByVal searchval As String, ByVal sharedRoomType As String) As DataTable
             Return DataAccess.Query("SELECT RTC_DESC, RT_CODE, RTC_ALIAS, RTN_TARIFF FROM roomtype r WHERE MH_CODE = @p0 AND (COALESCE(@p1, '') = '' OR RC_CODE = @p1)" &
