@@ -6,7 +6,7 @@ cd "$(dirname "$0")"
 if [ -f db/run/db.pid ] && kill -0 "$(cat db/run/db.pid)" 2>/dev/null; then
   echo "The module is running: stop it first (./start.sh stop)." >&2; exit 1
 fi
-rm -rf db/test-data src/App_Data
+rm -rf db/test-data
 trap './start.sh stop' EXIT
 DATA_DIR=$PWD/db/test-data ./start.sh
 mariadb --defaults-file=db/mariadb.cnf --socket=db/run/db.sock -uroot ipdb <tests/data.sql
