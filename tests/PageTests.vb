@@ -5,7 +5,7 @@ Public Class PageTests
     <Fact>
     Public Sub NoSessionOrEmptyUserAnswersSessionExpired()
         Using anonymous As New Net.Http.HttpClient
-            Assert.Equal("Session Expired.", anonymous.GetStringAsync("http://127.0.0.1:" & If(Environment.GetEnvironmentVariable("WEB_PORT"), "8080") & "/IP/IPAjaxRequest.aspx?ReqType=IP_SetBLCounter&MHCODE=H1").Result)
+            Assert.Equal("Session Expired.", anonymous.GetStringAsync(BaseUrl & "/IP/IPAjaxRequest.aspx?ReqType=IP_SetBLCounter&MHCODE=H1").Result)
         End Using
         Assert.Equal("Session Expired.", Ask(SignedIn(""), "ReqType=IP_SetBLCounter&MHCODE=H1"))
     End Sub

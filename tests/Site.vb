@@ -9,7 +9,7 @@ Imports Xunit
 Public Module Site
     Public ReadOnly Root As String = FindRoot(AppContext.BaseDirectory)
     Public ReadOnly LogFile As String = Path.Combine(Root, "src", "App_Data", "ErrorLog.txt")
-    Private ReadOnly BaseUrl As String = "http://127.0.0.1:" & If(Environment.GetEnvironmentVariable("WEB_PORT"), "8080")
+    Public ReadOnly BaseUrl As String = "http://127.0.0.1:" & If(Environment.GetEnvironmentVariable("WEB_PORT"), "8080")
 
     Private Function FindRoot(ByVal dir As String) As String
         Do Until File.Exists(Path.Combine(dir, "start.sh"))
