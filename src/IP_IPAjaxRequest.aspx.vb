@@ -126,9 +126,9 @@ Partial Public Class IP_IPAjaxRequest
                         Case "F" : StatusClass = "Fumigation"
                         Case "B" : StatusClass = "Blocking"
                         ' Codes not listed above are only checked for a bystander. Otherwise
-                        ' StatusClass is not set here.
+                        ' StatusClass stays empty.
                         Case Else
-
+                            StatusClass = ""
                             Dim flag As Boolean = False
                             Dim drs As DataRow() = DtIPDetails.[Select]("BD_CODE='" & dr("BD_CODE") & "' And Rmc_Occupby = 'B' ")
                             If drs.Count > 0 Then
@@ -147,6 +147,7 @@ Partial Public Class IP_IPAjaxRequest
                 ' arrive together. The sort order above has to keep RTC_DESC as its first key.
                 If NSDesc <> dr("RTC_DESC") Then
                     If NSDesc <> "" Then strBuilder.AppendLine("</div>")
+                    subNsDesc = ""
                     ' StatusCounter goes up on every row, so each group div gets a distinct id.
                     ' The header's title names that id.
                     strBuilder.AppendLine("<div class='divRoomStatusHeader' title='divTableStatus" & StatusCounter & "'>" & Server.HtmlEncode(Convert.ToString(dr("RTC_DESC"))) & "</div><div class='divRoomStatusGroup' style='display:block' id='divTableStatus" & StatusCounter & "'>")
@@ -163,8 +164,8 @@ Partial Public Class IP_IPAjaxRequest
                         strSubNsTitle = "Room Type"
                     End If
 
-                    ' A sub-header is written only when the sub value changes from the previous
-                    ' row.
+                    ' A sub-header is written at the start of each group and then only when the
+                    ' sub value changes from the previous row.
                     If subNsDesc <> strSubNs Then strBuilder.AppendLine("<div class='Clear'></div><div class='divSubRoomStatusHeader' title='" & strSubNsTitle & "'>" & Server.HtmlEncode(strSubNs) & "</div><div class='Clear'></div>")
                     If BedStatusType = "R" Then
                         subNsDesc = dr("nsDesc").ToString()
@@ -237,13 +238,14 @@ Partial Public Class IP_IPAjaxRequest
                 End If
 
             Next
-            If StatusCounter = 0 Then
+            ' NSDesc stays empty only when no bed was drawn; otherwise the last group is still open.
+            If NSDesc = "" Then
                 strBuilder.AppendLine("<div class='BedStatusEmpty'  style='color:black;margin-bottom:3px;font-size:14px;'>")
                 strBuilder.AppendLine("Bed Status Not Avaialbe !")
                 strBuilder.AppendLine("</div>")
             End If
 
-            strBuilder.AppendLine("</div>")
+            If NSDesc <> "" Then strBuilder.AppendLine("</div>")
             strBuilder.AppendLine("</div>")
             strBuilder.AppendLine("</div>")
             Dim StatusRight As String = ""
