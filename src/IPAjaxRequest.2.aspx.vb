@@ -97,7 +97,7 @@ Partial Class IP_IPAjaxRequest
                 str.AppendLine("<input type='hidden' id='hidIpNo' runat='server' value='" & HttpUtility.HtmlEncode(row("IP_NO")) & "' /><input type='hidden' value='" + HttpUtility.HtmlEncode(row("sac_alias").ToString().Replace(".", "") & ". " & row("PTNAME")) &
                                     "' runat='server' id='hdptname' />")
                 ' ProperCase changes "ABC DEF" to "Abc Def".
-                str.AppendLine("<input type='hidden' id='hidPtNo' runat='server' value='" & HttpUtility.HtmlEncode(row("PT_NO")) & "' /><input type='hidden' value='Dr. " + HttpUtility.HtmlEncode(StrConv(row("Doc_Name"), VbStrConv.ProperCase)) & "' runat='server' id='hddcname' /></td>")
+                str.AppendLine("<input type='hidden' id='hidPtNo' runat='server' value='" & HttpUtility.HtmlEncode(row("PT_NO")) & "' /><input type='hidden' value='Dr. " + HttpUtility.HtmlEncode(If(IsDBNull(row("Doc_Name")), "", StrConv(row("Doc_Name"), VbStrConv.ProperCase))) & "' runat='server' id='hddcname' /></td>")
                 str.AppendLine("<td  style='width:10%'>" + Convert.ToDateTime(row("IPD_DATE")).Date.ToString("dd/MM/yyyy") & "</td>")
                 str.AppendLine("<td  style='width:10%'>" & HttpUtility.HtmlEncode(row("PT_NO")) & "</td>")
                 str.AppendLine("<td style='font-weight:bold;vertical-align:middle;width:27%;' class='PInfoTd' valign='middle'>")
@@ -288,7 +288,7 @@ Partial Class IP_IPAjaxRequest
             ' i stays zero only when GetIPList returned no rows.
             If i = 0 Then
                 str.AppendLine("<tr>")
-                str.AppendLine("<td colspan='13' style='text-align:center'>No Admission Found</td>")
+                str.AppendLine("<td colspan='14' style='text-align:center'>No Admission Found</td>")
                 str.AppendLine("</tr>")
             End If
             str.AppendLine("</table>")

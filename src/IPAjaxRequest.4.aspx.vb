@@ -34,11 +34,11 @@ Partial Public Class IP_IPAjaxRequest
 
             If Request.Item("ctrlId") <> "" Then
                 For Each InvRow As DataRow In dt.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertCustomer('" + InvRow("CUC_NAME").ToString.Replace("'", "\'") + "','" + System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(Request.Item("ctrlId"))) + "','" & InvRow("CU_CODE") & "','" & InvRow("CUC_INSURANCE") & "');"">" & Regex.Replace(InvRow("CUC_NAME").ToString, sWord.Replace(".", "\."), "<span style='color:red'>" + System.Web.HttpUtility.HtmlEncode(sWord) + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertCustomer('" + JsArg(InvRow("CUC_NAME")) + "','" + System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(Request.Item("ctrlId"))) + "','" & JsArg(InvRow("CU_CODE")) & "','" & JsArg(InvRow("CUC_INSURANCE")) & "');"">" & HighlightMatch(InvRow("CUC_NAME").ToString, sWord) & "</a></li>")
                 Next
             Else
                 For Each InvRow As DataRow In dt.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertCustomer('" + InvRow("CUC_NAME").ToString.Replace("'", "\'") + "','" & InvRow("CU_CODE") & "','" & InvRow("CUC_INSURANCE") & "');"">" & Regex.Replace(InvRow("CUC_NAME").ToString, sWord.Replace(".", "\."), "<span style='color:red'>" + System.Web.HttpUtility.HtmlEncode(sWord) + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertCustomer('" + JsArg(InvRow("CUC_NAME")) + "','" & JsArg(InvRow("CU_CODE")) & "','" & JsArg(InvRow("CUC_INSURANCE")) & "');"">" & HighlightMatch(InvRow("CUC_NAME").ToString, sWord) & "</a></li>")
                 Next
 
             End If
@@ -85,7 +85,8 @@ Partial Public Class IP_IPAjaxRequest
 
 
                 For Each InvRow As DataRow In ObjRoomtype.Rows
-                    sb.AppendLine("<tr class='bedrow' style='cursor:pointer;  background-color:#e1e1e1; border-bottom:1px solid #e1e1e1' tabindex='1' onclick=""javascript:InsertRoomType('" + InvRow("Rt_Code").ToString.Replace("'", "\'") + "','" & InvRow("Rtc_Desc") & "','" & InvRow("Rtc_Alias") & "');""><td class='trclassUOM' tabindex='1' id=row_" & i & " >" & Regex.Replace(InvRow("Rtc_Desc").ToString, searchval.Replace(".", "\."), "<span style='color:red'>" + System.Web.HttpUtility.HtmlEncode(searchval) + "</span>", RegexOptions.IgnoreCase) & "</td><td style='text-decoration: none;' class='trclassUOM' tabindex='2' id=row_" & i & "><span>" & Regex.Replace(InvRow("Rtc_Alias").ToString, searchval.Replace(".", "\."), "<span style='color:red'>" + System.Web.HttpUtility.HtmlEncode(searchval) + "</span>", RegexOptions.IgnoreCase) & "</span></td></tr>")
+                    sb.AppendLine("<tr class='bedrow' style='cursor:pointer;  background-color:#e1e1e1; border-bottom:1px solid #e1e1e1' tabindex='1' onclick=""javascript:InsertRoomType('" + JsArg(InvRow("Rt_Code")) + "','" & JsArg(InvRow("Rtc_Desc")) & "','" & JsArg(InvRow("Rtc_Alias")) & "');""><td class='trclassUOM' tabindex='1' id=row_" & i & " >" & HighlightMatch(InvRow("Rtc_Desc").ToString, searchval) & "</td><td style='text-decoration: none;' class='trclassUOM' tabindex='2' id=row_" & i & "><span>" & HighlightMatch(InvRow("Rtc_Alias").ToString, searchval) & "</span></td></tr>")
+                    i = i + 1
                 Next
 
 
@@ -122,9 +123,9 @@ Partial Public Class IP_IPAjaxRequest
 
             For Each InvRow As DataRow In ObjRoomtype.Rows
                 If IsNothing(Mode) Then
-                    sb.AppendLine("<li><a href='javascript:InsertRoomType('" & InvRow("RTC_ALIAS") & "','" & InvRow("RT_CODE") & "');' onclick=""javascript:InsertRoomType('" & InvRow("RTC_ALIAS") & "','" & InvRow("RT_CODE") & "');"">" & Regex.Replace(InvRow("RTC_DESC").ToString, searchval.Replace(".", "\."), "<span style='color:red'>" + System.Web.HttpUtility.HtmlEncode(searchval) + "</span>", RegexOptions.IgnoreCase) & "<span style='color:rgb(7, 107, 173);margin-left: 7px;font-weight: bold;'>(" & Regex.Replace(InvRow("RTC_ALIAS").ToString, searchval.Replace(".", "\."), "<span style='color:red'>" + System.Web.HttpUtility.HtmlEncode(searchval) + "</span>", RegexOptions.IgnoreCase) & ")</span></a></li>")
+                    sb.AppendLine("<li><a href='javascript:InsertRoomType('" & JsArg(InvRow("RTC_ALIAS")) & "','" & JsArg(InvRow("RT_CODE")) & "');' onclick=""javascript:InsertRoomType('" & JsArg(InvRow("RTC_ALIAS")) & "','" & JsArg(InvRow("RT_CODE")) & "');"">" & HighlightMatch(InvRow("RTC_DESC").ToString, searchval) & "<span style='color:rgb(7, 107, 173);margin-left: 7px;font-weight: bold;'>(" & HighlightMatch(InvRow("RTC_ALIAS").ToString, searchval) & ")</span></a></li>")
                 ElseIf Mode.Trim = "ByStandRoomType" Then
-                    sb.AppendLine("<li><a href='javascript:InsertByStandRoomType('" & InvRow("RTC_ALIAS") & "','" & InvRow("RT_CODE") & "');' onclick=""javascript:InsertByStandRoomType('" & InvRow("RTC_ALIAS") & "','" & InvRow("RT_CODE") & "');"">" & Regex.Replace(InvRow("RTC_DESC").ToString, searchval.Replace(".", "\."), "<span style='color:red'>" + System.Web.HttpUtility.HtmlEncode(searchval) + "</span>", RegexOptions.IgnoreCase) & "<span style='color:rgb(7, 107, 173);margin-left: 7px;font-weight: bold;'>(" & Regex.Replace(InvRow("RTC_ALIAS").ToString, searchval.Replace(".", "\."), "<span style='color:red'>" + System.Web.HttpUtility.HtmlEncode(searchval) + "</span>", RegexOptions.IgnoreCase) & ")</span></a></li>")
+                    sb.AppendLine("<li><a href='javascript:InsertByStandRoomType('" & JsArg(InvRow("RTC_ALIAS")) & "','" & JsArg(InvRow("RT_CODE")) & "');' onclick=""javascript:InsertByStandRoomType('" & JsArg(InvRow("RTC_ALIAS")) & "','" & JsArg(InvRow("RT_CODE")) & "');"">" & HighlightMatch(InvRow("RTC_DESC").ToString, searchval) & "<span style='color:rgb(7, 107, 173);margin-left: 7px;font-weight: bold;'>(" & HighlightMatch(InvRow("RTC_ALIAS").ToString, searchval) & ")</span></a></li>")
                 End If
             Next
             If ObjRoomtype.Rows.Count > 0 Then
@@ -151,8 +152,8 @@ Partial Public Class IP_IPAjaxRequest
                 sb.AppendLine("<Ul>")
             End If
             For Each InvRow As DataRow In ObjRoomtype.Rows
-                sb.AppendLine("<li><a href=""javascript:InsertEncounterType('" & InvRow("ECC_DESC") & "','" & InvRow("EC_CODE") & "','" & System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(Type)) & "');"">" & _
-                              Regex.Replace(InvRow("ECC_DESC").ToString, searchval.Replace(".", "\."), "<span style='color:red'>" + System.Web.HttpUtility.HtmlEncode(searchval) + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                sb.AppendLine("<li><a href=""javascript:InsertEncounterType('" & JsArg(InvRow("ECC_DESC")) & "','" & JsArg(InvRow("EC_CODE")) & "','" & System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(Type)) & "');"">" & _
+                              HighlightMatch(InvRow("ECC_DESC").ToString, searchval) & "</a></li>")
             Next
             If ObjRoomtype.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")

@@ -29,9 +29,9 @@ Partial Class IP_IPAjaxRequest
             End If
             For Each dr As DataRow In dt.Rows
                 If txtInput = "txtAssignedDoctor" Then
-                    sb.AppendLine("<li><a href=""javascript:InsertAssignedDoctor('" & dr.Item("DOC_NAME") & "','" & dr.Item("DO_CODE") & "');"">" & HighlightMatch(dr.Item("DOC_NAME").ToString(), searchval) & "</a></li>")
+                    sb.AppendLine("<li><a href=""javascript:InsertAssignedDoctor('" & JsArg(dr.Item("DOC_NAME")) & "','" & JsArg(dr.Item("DO_CODE")) & "');"">" & HighlightMatch(dr.Item("DOC_NAME").ToString(), searchval) & "</a></li>")
                 Else
-                    sb.AppendLine("<li><a href=""javascript:InsertDoctor('" & dr.Item("DOC_NAME") & "','" & dr.Item("DO_CODE") & "');"">" & HighlightMatch(dr.Item("DOC_NAME").ToString(), searchval) & "</a></li>")
+                    sb.AppendLine("<li><a href=""javascript:InsertDoctor('" & JsArg(dr.Item("DOC_NAME")) & "','" & JsArg(dr.Item("DO_CODE")) & "');"">" & HighlightMatch(dr.Item("DOC_NAME").ToString(), searchval) & "</a></li>")
                 End If
             Next
             If dt.Rows.Count > 0 Then
@@ -57,7 +57,7 @@ Partial Class IP_IPAjaxRequest
                 sb.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                sb.AppendLine("<li><a href=""javascript:InsertSearchDoctor('" & dr.Item("DOC_NAME") & "','" & dr.Item("DO_CODE") & "');"">" & HighlightMatch(dr.Item("DOC_NAME").ToString(), searchval) & "</a></li>")
+                sb.AppendLine("<li><a href=""javascript:InsertSearchDoctor('" & JsArg(dr.Item("DOC_NAME")) & "','" & JsArg(dr.Item("DO_CODE")) & "');"">" & HighlightMatch(dr.Item("DOC_NAME").ToString(), searchval) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
@@ -82,7 +82,7 @@ Partial Class IP_IPAjaxRequest
                 sb.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                sb.AppendLine("<li><a href=""javascript:InsertAdmissionType('" & dr.Item("ADC_DESCRIPTION") & "','" & dr.Item("AD_CODE") & "');"">" & HighlightMatch(dr.Item("ADC_DESCRIPTION").ToString(), searchval) & "</a></li>")
+                sb.AppendLine("<li><a href=""javascript:InsertAdmissionType('" & JsArg(dr.Item("ADC_DESCRIPTION")) & "','" & JsArg(dr.Item("AD_CODE")) & "');"">" & HighlightMatch(dr.Item("ADC_DESCRIPTION").ToString(), searchval) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
@@ -107,7 +107,7 @@ Partial Class IP_IPAjaxRequest
                 sb.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                sb.AppendLine("<li><a href=""javascript:InsertReasonForAdmission('" & dr.Item("RSC_DESC") & "','" & dr.Item("RS_CODE") & "','" & dr.Item("RSN_DAYS") & "');"">" & HighlightMatch(dr.Item("RSC_DESC").ToString(), searchval) & "</a></li>")
+                sb.AppendLine("<li><a href=""javascript:InsertReasonForAdmission('" & JsArg(dr.Item("RSC_DESC")) & "','" & JsArg(dr.Item("RS_CODE")) & "','" & JsArg(dr.Item("RSN_DAYS")) & "');"">" & HighlightMatch(dr.Item("RSC_DESC").ToString(), searchval) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
@@ -131,7 +131,7 @@ Partial Class IP_IPAjaxRequest
                 sb.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                sb.AppendLine("<li><a href=""javascript:InsertSpouceRelation('" & dr.Item("RELATIONCODE") & "','" & dr.Item("RELATIONSHIP") & "');"">" & HighlightMatch(dr.Item("RELATIONSHIP").ToString(), sWord) & "</a></li>")
+                sb.AppendLine("<li><a href=""javascript:InsertSpouceRelation('" & JsArg(dr.Item("RELATIONCODE")) & "','" & JsArg(dr.Item("RELATIONSHIP")) & "');"">" & HighlightMatch(dr.Item("RELATIONSHIP").ToString(), sWord) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
@@ -154,7 +154,7 @@ Optional ByVal scCode As String = "")
                 sb.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                sb.AppendLine("<li><a href=""javascript:InsertPackage('" & dr.Item("PKC_DESC") & "','" & dr.Item("PK_CODE") & "','" & dr.Item("Amount") & "','" & dr.Item("PackAmount") & "','" & dr.Item("pkc_ipstay") & "');"">" & HighlightMatch(dr.Item("PKC_DESC").ToString(), sWord) & "</a></li>")
+                sb.AppendLine("<li><a href=""javascript:InsertPackage('" & JsArg(dr.Item("PKC_DESC")) & "','" & JsArg(dr.Item("PK_CODE")) & "','" & JsArg(dr.Item("Amount")) & "','" & JsArg(dr.Item("PackAmount")) & "','" & JsArg(dr.Item("pkc_ipstay")) & "');"">" & HighlightMatch(dr.Item("PKC_DESC").ToString(), sWord) & "</a></li>")
             Next
 
             If dt.Rows.Count > 0 Then
@@ -180,7 +180,7 @@ Optional ByVal scCode As String = "")
                 sb.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                sb.AppendLine("<li><a href=""javascript:InsertPtScheme('" & dr.Item("SC_CODE") & "','" & dr.Item("SCC_DESC") & "');"">" & HighlightMatch(dr.Item("SCC_DESC").ToString(), sWord) & "</a></li>")
+                sb.AppendLine("<li><a href=""javascript:InsertPtScheme('" & JsArg(dr.Item("SC_CODE")) & "','" & JsArg(dr.Item("SCC_DESC")) & "');"">" & HighlightMatch(dr.Item("SCC_DESC").ToString(), sWord) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
@@ -203,7 +203,7 @@ Optional ByVal scCode As String = "")
                 sb.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                sb.AppendLine("<li><a href=""javascript:InsertID('" & dr.Item("ID_CODE") & "','" & dr.Item("IDC_DESC") & "');"">" & HighlightMatch(dr.Item("IDC_DESC").ToString(), searchval) & "</a></li>")
+                sb.AppendLine("<li><a href=""javascript:InsertID('" & JsArg(dr.Item("ID_CODE")) & "','" & JsArg(dr.Item("IDC_DESC")) & "');"">" & HighlightMatch(dr.Item("IDC_DESC").ToString(), searchval) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
@@ -220,12 +220,12 @@ Optional ByVal scCode As String = "")
         Dim dt As New DataTable
         Dim sb As New Text.StringBuilder
         Try
-            dt = ObjIpPettyCashBLL.GeDescriptionList("")
+            dt = ObjIpPettyCashBLL.GeDescriptionList(sWord)
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                sb.AppendLine("<li><a href=""javascript:InsertDescription('" & dr.Item("PtC_DESCRIPTION") & "','" & dr.Item("PtC_CODE") & "');"">" & HighlightMatch(dr.Item("PtC_DESCRIPTION").ToString(), sWord) & "</a></li>")
+                sb.AppendLine("<li><a href=""javascript:InsertDescription('" & JsArg(dr.Item("PtC_DESCRIPTION")) & "','" & JsArg(dr.Item("PtC_CODE")) & "');"">" & HighlightMatch(dr.Item("PtC_DESCRIPTION").ToString(), sWord) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
@@ -246,7 +246,7 @@ Optional ByVal scCode As String = "")
                 sb.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:Insertcategory('" & dr.Item("PCC_DESC").ToString().Replace("'", "\'") & "','" & dr.Item("PC_CODE") & "');"">" & HighlightMatch(dr.Item("PCC_DESC").ToString(), seachval) & "</a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:Insertcategory('" & JsArg(dr.Item("PCC_DESC")) & "','" & JsArg(dr.Item("PC_CODE")) & "');"">" & HighlightMatch(dr.Item("PCC_DESC").ToString(), seachval) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
@@ -264,11 +264,16 @@ Optional ByVal scCode As String = "")
         Dim last As Integer = 0
         For Each m As Match In Regex.Matches(text, Regex.Escape(searchval), RegexOptions.IgnoreCase)
             result.Append(HttpUtility.HtmlEncode(text.Substring(last, m.Index - last)))
-            result.Append("<span style='color:red'>").Append(HttpUtility.HtmlEncode(searchval)).Append("</span>")
+            result.Append("<span style='color:red'>").Append(HttpUtility.HtmlEncode(m.Value)).Append("</span>")
             last = m.Index + m.Length
         Next
         result.Append(HttpUtility.HtmlEncode(text.Substring(last)))
         Return result.ToString()
+    End Function
+
+    ''' <summary>A value as a string argument of a script call inside a double-quoted HTML attribute.</summary>
+    Private Function JsArg(ByVal value As Object) As String
+        Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Convert.ToString(value)))
     End Function
 
     ''' <summary>
@@ -287,7 +292,7 @@ Optional ByVal scCode As String = "")
                     values.Add(If(TypeOf dr(col) Is Decimal, CDec(dr(col)).ToString("F" & decimalCount, System.Globalization.CultureInfo.InvariantCulture), dr(col).ToString()))
                 Next
                 If extra IsNot Nothing Then values.Add(extra)
-                sb.AppendLine("<li><a href=""javascript:" & jsFunction & "('" & String.Join("','", values.Select(Function(v) HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(v)))) & "');"">" & HighlightMatch(dr(textColumn).ToString(), searchval) & "</a></li>")
+                sb.AppendLine("<li><a href=""javascript:" & jsFunction & "('" & String.Join("','", values.Select(Function(v) JsArg(v))) & "');"">" & HighlightMatch(dr(textColumn).ToString(), searchval) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then sb.AppendLine("</Ul>")
             Response.Write(sb.ToString())

@@ -51,13 +51,13 @@ Partial Class IP_IPAjaxRequest
                     ''rptRoomAltTable
                     sb.AppendLine("<tr>")
 
-                    sb.AppendLine(" <td style='width: 10%; padding-left:1%'>" & IIf(IsDBNull(dr("RTC_DESC").ToString()), "", dr("RTC_DESC")) & "</td>")
-                    sb.AppendLine(" <td style='width: 20%; padding-left:1%'>" & IIf(IsDBNull(dr("PT_NO").ToString()), "", dr("PT_NO")) & "</td>")
+                    sb.AppendLine(" <td style='width: 10%; padding-left:1%'>" & HttpUtility.HtmlEncode(IIf(IsDBNull(dr("RTC_DESC").ToString()), "", dr("RTC_DESC"))) & "</td>")
+                    sb.AppendLine(" <td style='width: 20%; padding-left:1%'>" & HttpUtility.HtmlEncode(IIf(IsDBNull(dr("PT_NO").ToString()), "", dr("PT_NO"))) & "</td>")
                     ''Issue id=3028
-                    sb.AppendLine(" <td style='width: 20%; padding-left:1%'>" & IIf(IsDBNull(dr("sacalias").ToString()), "", dr("sacalias").ToString().Replace(".", "")) & ". " & IIf(IsDBNull(dr("PTC_PTNAME")), "", StrConv(dr("PTC_PTNAME"), vbProperCase)) & "</td>")
+                    sb.AppendLine(" <td style='width: 20%; padding-left:1%'>" & HttpUtility.HtmlEncode(IIf(IsDBNull(dr("sacalias").ToString()), "", dr("sacalias").ToString().Replace(".", "")) & ". " & If(IsDBNull(dr("PTC_PTNAME")), "", StrConv(dr("PTC_PTNAME"), vbProperCase))) & "</td>")
                     sb.AppendLine(" <td style='width: 10%; padding-left:1%'>" & CDate(dr("BKD_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "</td>")
                     sb.AppendLine(" <td style='width: 10%; padding-left:1%'>" & CDate(dr("BKD_BOOKING")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "</td>")
-                    sb.AppendLine(" <td style='width: 20%; padding-left:1%'>Dr." & IIf(IsDBNull(dr("DOC_NAME").ToString()), "", StrConv(dr("DOC_NAME"), vbProperCase)) & "</td>")
+                    sb.AppendLine(" <td style='width: 20%; padding-left:1%'>Dr." & HttpUtility.HtmlEncode(If(IsDBNull(dr("DOC_NAME")), "", StrConv(dr("DOC_NAME"), vbProperCase))) & "</td>")
                     sb.AppendLine(" <td style='width: 20%; padding-left:1%'><input type='hidden' runat='server' class='bkslno' value='" & dr("BK_SLNO") & "'/>")
                     If dr("BKC_CANCEL") <> "C" Then
                         sb.AppendLine(" <select id='Rptstatusselect' class='statRpt' runat='server' style='width:110px' >")
@@ -198,15 +198,15 @@ Partial Class IP_IPAjaxRequest
                         sb.AppendLine("<tr class='searchclick'>")
                     End If
 
-                    sb.AppendLine("<td style='text-align: left;'>" & count & " <input type='hidden' runat='server' id='ipnosearchhidden' value=" & dr("IP_NO") & " /><input type='hidden' runat='server' id='docodesearchhidden' value=" & dr("DO_CODE") & " /><input type='hidden' runat='server' id='admdatesearchhidden' value=" & dr("IPD_DATE") & " /><input type='hidden' runat='server' id='ptnosearchhidden' value=" & dr("PT_NO") & " /> </td>")
+                    sb.AppendLine("<td style='text-align: left;'>" & count & " <input type='hidden' runat='server' id='ipnosearchhidden' value='" & HttpUtility.HtmlEncode(dr("IP_NO")) & "' /><input type='hidden' runat='server' id='docodesearchhidden' value='" & HttpUtility.HtmlEncode(dr("DO_CODE")) & "' /><input type='hidden' runat='server' id='admdatesearchhidden' value='" & dr("IPD_DATE") & "' /><input type='hidden' runat='server' id='ptnosearchhidden' value='" & HttpUtility.HtmlEncode(dr("PT_NO")) & "' /> </td>")
                     sb.AppendLine("<td style='text-align: left;'>" & objGF.GetDateString(CDate(dr("IPD_DATE")), "dd/MM/yyyy hh:mm:ss tt") & "</td>")
-                    sb.AppendLine("<td style='text-align: left;'>" & dr("IP_NO") & "</td>")
-                    sb.AppendLine("<td style='text-align: left;'>" & dr("PT_NO") & "</td>")
+                    sb.AppendLine("<td style='text-align: left;'>" & HttpUtility.HtmlEncode(dr("IP_NO")) & "</td>")
+                    sb.AppendLine("<td style='text-align: left;'>" & HttpUtility.HtmlEncode(dr("PT_NO")) & "</td>")
                     ''Issue id=3028
-                    sb.AppendLine("<td class='IpTableField' style='text-align: left; '>" & dr("SACALIAS").ToString().Replace(".", "") & "." & StrConv(dr("PTC_PTNAME"), vbProperCase) & " </td>")
-                    sb.AppendLine("<td class='IpTableField' style='text-align: left; '>Dr." & StrConv(dr("DOC_NAME"), vbProperCase) & "</td>")
-                    sb.AppendLine("<td class='IpTableField' style='text-align: left; '>" & dr("INC_DESC") & "</td>")
-                    sb.AppendLine("<td class='IpTableField' style='text-align: left;'>" & dr("CUC_NAME") & "</td>")
+                    sb.AppendLine("<td class='IpTableField' style='text-align: left; '>" & HttpUtility.HtmlEncode(dr("SACALIAS").ToString().Replace(".", "") & "." & StrConv(dr("PTC_PTNAME"), vbProperCase)) & " </td>")
+                    sb.AppendLine("<td class='IpTableField' style='text-align: left; '>Dr." & HttpUtility.HtmlEncode(StrConv(dr("DOC_NAME"), vbProperCase)) & "</td>")
+                    sb.AppendLine("<td class='IpTableField' style='text-align: left; '>" & HttpUtility.HtmlEncode(dr("INC_DESC")) & "</td>")
+                    sb.AppendLine("<td class='IpTableField' style='text-align: left;'>" & HttpUtility.HtmlEncode(dr("CUC_NAME")) & "</td>")
                     sb.AppendLine("</tr>")
                 Next
                 sb.AppendLine("        </tbody>")
@@ -256,7 +256,8 @@ Partial Class IP_IPAjaxRequest
 
                 For Each dr As DataRow In dt.Rows
                     If Not dr("Cr_Name").ToString.Equals("null") Then
-                        sb.AppendLine("<tr tabindex='" & count & "'><td class='trclassUOM' tabindex='" & count & "' id=row_" & flag & "><a href='javascript:void(0)'  style='text-decoration: none' onclick=""javascript:InsertCurrency('" & dr("Cr_Code") & "','" & dr("Cr_Rate") & "','" & dr("Cr_Name") & "','" & dr("Cr_Notation") & "');"">" & Regex.Replace(dr("Cr_Name").ToString(), seachval.Replace(".", "\."), "<span style='color:red'>" & seachval & "</span>", RegexOptions.IgnoreCase) & "</a></td><td class='trclassUOM' tabindex='" & count & "' id=row_" & flag & "><spab    onclick=""javascript:InsertCurrency('" & dr("Cr_Code") & "','" & dr("Cr_Rate") & "','" & dr("Cr_Name") & "','" & dr("Cr_Notation") & "');"">" & Regex.Replace(dr("Cr_Rate").ToString(), seachval.Replace(".", "\."), "<span style='color:red'>" & seachval & "</span>", RegexOptions.IgnoreCase) & "</span></td></tr>")
+                        sb.AppendLine("<tr tabindex='" & count & "'><td class='trclassUOM' tabindex='" & count & "' id=row_" & flag & "><a href='javascript:void(0)'  style='text-decoration: none' onclick=""javascript:InsertCurrency('" & JsArg(dr("Cr_Code")) & "','" & JsArg(dr("Cr_Rate")) & "','" & JsArg(dr("Cr_Name")) & "','" & JsArg(dr("Cr_Notation")) & "');"">" & HighlightMatch(dr("Cr_Name").ToString(), seachval) & "</a></td><td class='trclassUOM' tabindex='" & count & "' id=row_" & flag & "><spab    onclick=""javascript:InsertCurrency('" & JsArg(dr("Cr_Code")) & "','" & JsArg(dr("Cr_Rate")) & "','" & JsArg(dr("Cr_Name")) & "','" & JsArg(dr("Cr_Notation")) & "');"">" & HighlightMatch(dr("Cr_Rate").ToString(), seachval) & "</span></td></tr>")
+                        flag = flag + 1
                     End If
                 Next
                 sb.AppendLine("</tbody>")

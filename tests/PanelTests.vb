@@ -25,6 +25,7 @@ Public Class PanelTests
         Assert.Contains("id='chkRefPatient' checked", html)
         Assert.Contains("<input type='checkbox' id='chkRefPatient' />", Page("ReqType=IP_IpList&nscode=N1"))
         Assert.Contains("No Admission Found", Page("ReqType=IP_IpList&nscode=N3"))
+        Assert.Contains("value='Dr. ' runat='server' id='hddcname'", Page("ReqType=IP_IpList&nscode=N2"))
     End Sub
 
     <Fact>
@@ -74,11 +75,12 @@ Public Class PanelTests
 
     <Fact>
     Public Sub AdmissionSearchNarrowsByEachCriterion()
-        Const Rows As String = "id='ipnosearchhidden' value=(\w+)"
+        Const Rows As String = "id='ipnosearchhidden' value='(\w+)'"
         Assert.Contains("No data available in table", Page("ReqType=IP_IpListAdm"))
         Dim html = Page("ReqType=IP_IpListAdm&ptno=%20p004%20")
         Assert.Equal("IP4", All(html, Rows))
         Assert.Contains("<tr class='searchclick' style='color:red'>", html)
+        Assert.Contains("<td class='IpTableField' style='text-align: left;'>JONES &amp; &quot;SONS&quot;</td>", html)
         Assert.Contains(Date.Today.AddDays(-20).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " 09:00:00 AM</td>", html)
         Assert.Equal("IP4 IP1", All(Page("ReqType=IP_IpListAdm&ptname=kumar&MhCode=H1"), Rows))
         Assert.Equal("IP2 IP3", All(Page("ReqType=IP_IpListAdm&admfrom=" & Date.Today.AddDays(-2).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "&admto=" & Date.Today.AddDays(-1).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)), Rows))
@@ -89,8 +91,10 @@ Public Class PanelTests
     Public Sub RoomAllotmentReportListsTheBookingsOfThePeriod()
         Dim today = Date.Today.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
         Dim html = Page("ReqType=RoomAlot&fdate=" & today & "&tdate=" & today)
-        Assert.Equal("1 2", All(html, "class='bkslno' value='(\d+)'"))
-        Assert.Equal("F A", All(html, "<option value='(\w)' selected='selected'>"))
+        Assert.Equal("1 2 4", All(html, "class='bkslno' value='(\d+)'"))
+        Assert.Equal("F A C", All(html, "<option value='(\w)' selected='selected'>"))
+        Assert.Contains("<td style='width: 20%; padding-left:1%'>. </td>", html)
+        Assert.Contains("<td style='width: 20%; padding-left:1%'>Dr.</td>", html)
         Assert.Contains("<td style='width: 20%; padding-left:1%'>Mr. Ravi Kumar</td>", html)
         Assert.Equal("2", All(Page("ReqType=RoomAlot&fdate=" & today & "&tdate=" & today & "&docode=D2&stat=A"), "class='bkslno' value='(\d+)'"))
         html = Page("ReqType=RoomAlot&fdate=01/01/2020&tdate=01/01/2020")

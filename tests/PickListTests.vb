@@ -7,7 +7,10 @@ Public Class PickListTests
     Public Sub CustomersOfTheSessionHospital()
         Dim html = Page("ReqType=GetCustomermulti&Word=acme")
         Assert.Equal("InsertCustomer('ACME CORP','C1','Y') InsertCustomer('ACME TRADERS','C2','N')", All(html, Calls))
-        Assert.Contains("<span style='color:red'>acme</span> CORP", html)
+        Assert.Contains("<span style='color:red'>ACME</span> CORP", html)
+        html = Page("ReqType=GetCustomermulti&Word=jones")
+        Assert.Equal("InsertCustomer('JONES &amp; \&quot;SONS\&quot;','C4','N')", All(html, Calls))
+        Assert.Contains("<span style='color:red'>JONES</span> &amp; &quot;SONS&quot;</a>", html)
         Assert.Equal("InsertCustomer('ACME TRADERS','txtCus','C2','N')", All(Page("ReqType=GetCustomermulti&Word=acme&CustCode=C2&ctrlId=txtCus"), Calls))
         Assert.Equal("", Page("ReqType=GetCustomermulti&Word=zzz"))
     End Sub
@@ -16,7 +19,7 @@ Public Class PickListTests
     Public Sub RoomTypesForBookingOfTheSessionHospital()
         Dim html = Page("ReqType=GetRoomTypeIpBooking&searchval=dlx")
         Assert.Equal("InsertRoomType('RT1','Deluxe Room','DLX') InsertRoomType('RT2','Deluxe Suite','DST') InsertRoomType('RT3','General Ward','GEN')", All(html, "onclick=""javascript:(\w+\([^)]*\));"))
-        Assert.Contains("<span><span style='color:red'>dlx</span></span>", html)
+        Assert.Contains("<span><span style='color:red'>DLX</span></span>", html)
     End Sub
 
     <Fact>
@@ -32,11 +35,14 @@ Public Class PickListTests
         Assert.Equal("InsertDoctor('JOHN SMITH','D1') InsertDoctor('JOHNNY WALKER','D2')", All(Page("ReqType=IP_GetDoctor&MhCode=H1&searchval=john"), Calls))
         Assert.Equal("InsertAssignedDoctor('JOHN SMITH','D1') InsertAssignedDoctor('JOHNNY WALKER','D2')", All(Page("ReqType=IP_GetAssignedDoctor&MhCode=H1&searchval=john&txtInput=txtAssignedDoctor"), Calls))
         Assert.Equal("InsertSearchDoctor('JOHNNY WALKER','D2')", All(Page("ReqType=IP_GetSearchDoctor&MhCode=H1&searchval=walk"), Calls))
+        Assert.Equal("InsertDoctor('PETER O\u0027NEIL','D4')", All(Page("ReqType=IP_GetDoctor&MhCode=H1&searchval=neil"), Calls))
+        Assert.Equal("InsertAssignedDoctor('PETER O\u0027NEIL','D4')", All(Page("ReqType=IP_GetAssignedDoctor&MhCode=H1&searchval=neil&txtInput=txtAssignedDoctor"), Calls))
+        Assert.Equal("InsertSearchDoctor('PETER O\u0027NEIL','D4')", All(Page("ReqType=IP_GetSearchDoctor&MhCode=H1&searchval=neil"), Calls))
         For Each list In {"IP_DoctorList:InsertDoctorList", "IP_DoctorList2:InsertDoctorList2", "IP_StillBirthDoctorList:InsertStillBirthDoctor"}
             Dim parts = list.Split(":"c)
             Dim html = Page("ReqType=" & parts(0) & "&MhCode=H1&searchval=john")
             Assert.Equal(parts(1) & "('JOHN SMITH','D1') " & parts(1) & "('JOHNNY WALKER','D2')", All(html, Calls))
-            Assert.Contains("<span style='color:red'>john</span>NY WALKER", html)
+            Assert.Contains("<span style='color:red'>JOHN</span>NY WALKER", html)
             Assert.Equal("", Page("ReqType=" & parts(0) & "&MhCode=H1&searchval=zzz"))
         Next
     End Sub
@@ -45,11 +51,12 @@ Public Class PickListTests
     <InlineData("IP_GetEncounterEndStartType&Type=S&Emergency=N&searchval=adm", "InsertEncounterType('Admission Start','E1','S') InsertEncounterType('Admission Stay','E3','S')")>
     <InlineData("IP_GetAdmissionType&searchval=e", "InsertAdmissionType('Elective','A2') InsertAdmissionType('Emergency','A1')")>
     <InlineData("IP_GetReasonForAdmissionType&searchval=fev", "InsertReasonForAdmission('Fever and cough','RS2','3') InsertReasonForAdmission('Fever observation','RS1','2')")>
+    <InlineData("IP_GetReasonForAdmissionType&searchval=mother", "InsertReasonForAdmission('Mother\u0027s request','RS4','1')")>
     <InlineData("IP_RelationsList&sWord=father", "InsertSpouceRelation('R1','Father') InsertSpouceRelation('R2','Grandfather')")>
     <InlineData("IP_GetPackage&Rccode=RC1&Rtcode=RT1&Sccode=SC1&sWord=knee", "InsertPackage('Knee Scope Package','PK2','30000.000','30000.000','2') InsertPackage('Knee Surgery Package','PK1','45000.000','50000.000','3')")>
     <InlineData("GetScheme&sWord=scheme", "InsertPtScheme('SC1','Gold Scheme') InsertPtScheme('SC2','Silver Scheme')")>
     <InlineData("Getidproof&searchval=pass", "InsertID('ID2','Pass Book') InsertID('ID1','Passport')")>
-    <InlineData("IP_Description&searchval=ta", "InsertDescription('Taxi fare','P1') InsertDescription('Tea','P2')")>
+    <InlineData("IP_Description&searchval=ta", "InsertDescription('Taxi fare','P1')")>
     <InlineData("getprocategory&searchval=surgery", "Insertcategory('Surgery Major','PC2') Insertcategory('Surgery Minor','PC1')")>
     <InlineData("IP_GetSalutation&searchval=m", "InsertSalutation('Master','S3') InsertSalutation('Mr.','S1') InsertSalutation('Mrs.','S2')")>
     <InlineData("IP_GetDelivery&searchval=delivery", "InsertDelivery('Caesarean Delivery','DL2') InsertDelivery('Normal Delivery','DL1')")>
@@ -74,8 +81,8 @@ Public Class PickListTests
         Dim html = Page("ReqType=" & query)
         Assert.Equal(items, All(html, Calls))
         Dim typed = query.Substring(query.LastIndexOf("="c) + 1)
-        Assert.Contains("<span style='color:red'>" & typed & "</span>", html)
-        If Not query.StartsWith("IP_GetAdmissionType") AndAlso Not query.StartsWith("IP_Description") Then
+        Assert.Contains("<span style='color:red'>" & typed & "</span>", html, StringComparison.OrdinalIgnoreCase)
+        If Not query.StartsWith("IP_GetAdmissionType") Then
             Assert.Equal("", Page("ReqType=" & query.Substring(0, query.LastIndexOf("="c) + 1) & "zzz"))
         End If
     End Sub
@@ -84,7 +91,7 @@ Public Class PickListTests
     Public Sub ExchangeRatesHighlightTheTypedText()
         Dim html = Page("ReqType=GetExchangeRate&searchval=dollar")
         Assert.Equal("AUD USD", All(html, "onclick=""javascript:InsertCurrency\('(\w+)'.*?</a>"))
-        Assert.Contains("US <span style='color:red'>dollar</span></a>", html)
+        Assert.Contains("US <span style='color:red'>DOLLAR</span></a>", html)
         Assert.Equal("<span style='color:red'>Batch Not Found<span>", Page("ReqType=GetExchangeRate&searchval=yen"))
     End Sub
 End Class

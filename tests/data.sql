@@ -3,7 +3,7 @@ INSERT INTO hospital VALUES ('H1','Main Hospital','3'), ('H2','Branch Hospital',
 INSERT INTO hsettings VALUES (48, 'http://img.test');
 INSERT INTO codelist (CL_TYPE, CL_CODE, CLC_DESC, CL_PARENT) VALUES
  ('SAL','S1','Mr.',NULL), ('SAL','S2','Mrs.',NULL), ('SAL','S3','Master',NULL),
- ('DOC','D1','JOHN SMITH','H1'), ('DOC','D2','JOHNNY WALKER','H1'), ('DOC','D3','JOHN BRANCH','H2'),
+ ('DOC','D1','JOHN SMITH','H1'), ('DOC','D2','JOHNNY WALKER','H1'), ('DOC','D4','PETER O''NEIL','H1'), ('DOC','D3','JOHN BRANCH','H2'),
  ('NST','N1','Ward A','H1'), ('NST','N2','Ward B','H1'), ('NST','N3','Ward X','H2'),
  ('USR','U1','Admin User',NULL), ('INS','I1','Star Insurance',NULL),
  ('SCH','SC1','Gold Scheme',NULL), ('SCH','SC2','Silver Scheme',NULL),
@@ -31,22 +31,23 @@ INSERT INTO bed VALUES ('B1','A-101',1,'O','N','Y','N1','RT1'), ('B2','A-102',1,
  ('B6','A-106',0,'N','N','Y','N1','RT3'), ('B7','A-107',0,'B','N','Y','N1','RT1'), ('B8','A-108',0,'A','N','N','N1','RT1'),
  ('B9','X-901',0,'A','N','Y','N3','RT9'), ('B10','B-201',1,'O','N','Y','N2','RT3'), ('B11','A-109',0,'A','N','Y','N2','RT1'), ('B12','A-110',0,'A','N','Y','N1','RT1');
 INSERT INTO bedhold VALUES ('B4','H');
-INSERT INTO customer VALUES ('C1','ACME CORP','Y','H1'), ('C2','ACME TRADERS','N','H1'), ('C3','ACME BRANCH','N','H2');
+INSERT INTO customer VALUES ('C1','ACME CORP','Y','H1'), ('C2','ACME TRADERS','N','H1'), ('C3','ACME BRANCH','N','H2'), ('C4','JONES & "SONS"','N','H1');
 INSERT INTO ipadmiss VALUES
  ('IP1','P001',CURDATE() - INTERVAL 3 DAY + INTERVAL 10 HOUR,'D1','B1','U1','I1','SC1','C1','Y','Y','CV1',NULL,'CN',NULL,NULL,'H1'),
  ('IP2','P002',CURDATE() - INTERVAL 2 DAY + INTERVAL 15 HOUR,'D2','B2','U1',NULL,'SC2',NULL,'N','N',NULL,'TR2','VL',NULL,NULL,'H1'),
  ('IP3','P003',CURDATE() - INTERVAL 1 DAY,'D1','B5','U1',NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,'H1'),
- ('IP4','P004',CURDATE() - INTERVAL 20 DAY + INTERVAL 9 HOUR,'D1','B3','U1','I1',NULL,'C2',NULL,NULL,NULL,NULL,NULL,'R',NOW() - INTERVAL 10 DAY,'H1'),
- ('IP5','P005',CURDATE() - INTERVAL 5 DAY,'D2','B10','U1',NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NOW() - INTERVAL 30 HOUR,'H1');
+ ('IP4','P004',CURDATE() - INTERVAL 20 DAY + INTERVAL 9 HOUR,'D1','B3','U1','I1',NULL,'C4',NULL,NULL,NULL,NULL,NULL,'R',NOW() - INTERVAL 10 DAY,'H1'),
+ ('IP5','P005',CURDATE() - INTERVAL 5 DAY,'D9','B10','U1',NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NOW() - INTERVAL 30 HOUR,'H1');
 INSERT INTO rmall VALUES ('IP1','B1','P',NULL), ('IP2','B2','P',NULL), ('IP2','B2','B',NULL), ('IP3','B5','P',NULL),
  ('IP3','B5','B',NULL), ('IP4','B3','P',NOW() - INTERVAL 10 DAY), ('IP5','B10','P',NULL), ('IP5','B10','B',NULL);
 INSERT INTO surgeryreq VALUES ('IP1');
 INSERT INTO rounds VALUES ('IP1',CURDATE() + INTERVAL 1 HOUR), ('IP1',CURDATE() + INTERVAL 2 HOUR), ('IP2',CURDATE() - INTERVAL 1 DAY);
 INSERT INTO roombooking VALUES (1,'RT1','P001','D1',CURDATE() - INTERVAL 1 DAY,CURDATE() + INTERVAL 9 HOUR,'F'),
- (2,'RT2','P002','D2',CURDATE(),CURDATE() + INTERVAL 10 HOUR,'A'), (3,'RT3','P003','D1',CURDATE(),CURDATE() - INTERVAL 10 DAY,'C');
+ (2,'RT2','P002','D2',CURDATE(),CURDATE() + INTERVAL 10 HOUR,'A'), (3,'RT3','P003','D1',CURDATE(),CURDATE() - INTERVAL 10 DAY,'C'),
+ (4,'RT3','P009','D9',CURDATE(),CURDATE() + INTERVAL 11 HOUR,'C');
 INSERT INTO currency VALUES ('USD','US DOLLAR',83.1,'$'), ('AUD','AUSTRALIAN DOLLAR',55.2,'A$'), ('EUR','EURO',90,'E');
 INSERT INTO ippackage VALUES ('PK1','Knee Surgery Package',50000,3), ('PK2','Knee Scope Package',30000,2);
 INSERT INTO packagerate VALUES ('PK1',NULL,'RT1',NULL,45000);
-INSERT INTO admreason VALUES ('RS1','Fever observation',2), ('RS2','Fever and cough',3), ('RS3','Fracture',5);
+INSERT INTO admreason VALUES ('RS1','Fever observation',2), ('RS2','Fever and cough',3), ('RS3','Fracture',5), ('RS4','Mother''s request',1);
 INSERT INTO enctype VALUES ('E1','Admission Start','S','N'), ('E2','Admission Start Emergency','S','Y'),
  ('E3','Admission Stay','S','N'), ('E4','Admission End','E','N');

@@ -28,7 +28,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' <summary>Room bookings made from fromDate to toDate (whole days), of doctor doCode and status (F, A, C) when given.</summary>
         Public Function GetData(ByVal doCode As String, ByVal fromDate As DateTime, ByVal toDate As DateTime, ByVal status As String) As DataTable
             Return DataAccess.Query("SELECT k.BK_SLNO, t.RTC_DESC, k.PT_NO, s.CLC_DESC sacalias, p.PTC_PTNAME, k.BKD_DATE, k.BKD_BOOKING, d.CLC_DESC DOC_NAME, k.BKC_CANCEL" &
-                " FROM roombooking k JOIN patient p ON p.PT_NO = k.PT_NO JOIN codelist d ON d.CL_TYPE = 'DOC' AND d.CL_CODE = k.DO_CODE" &
+                " FROM roombooking k LEFT JOIN patient p ON p.PT_NO = k.PT_NO LEFT JOIN codelist d ON d.CL_TYPE = 'DOC' AND d.CL_CODE = k.DO_CODE" &
                 " LEFT JOIN roomtype t ON t.RT_CODE = k.RT_CODE LEFT JOIN codelist s ON s.CL_TYPE = 'SAL' AND s.CL_CODE = p.SA_CODE" &
                 " WHERE k.BKD_BOOKING >= @p1 AND k.BKD_BOOKING < @p2 AND (COALESCE(@p0, '') = '' OR k.DO_CODE = @p0)" &
                 " AND (COALESCE(@p3, '') = '' OR k.BKC_CANCEL = @p3) ORDER BY k.BKD_BOOKING, k.BK_SLNO", doCode, fromDate, toDate.AddDays(1), status)
