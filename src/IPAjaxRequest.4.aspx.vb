@@ -34,7 +34,7 @@ Partial Public Class IP_IPAjaxRequest
 
             If Request.Item("ctrlId") <> "" Then
                 For Each InvRow As DataRow In dt.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertCustomer('" + JsArg(InvRow("CUC_NAME")) + "','" + System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(Request.Item("ctrlId"))) + "','" & JsArg(InvRow("CU_CODE")) & "','" & JsArg(InvRow("CUC_INSURANCE")) & "');"">" & HighlightMatch(InvRow("CUC_NAME").ToString, sWord) & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertCustomer('" + JsArg(InvRow("CUC_NAME")) + "','" + JsArg(Request.Item("ctrlId")) + "','" & JsArg(InvRow("CU_CODE")) & "','" & JsArg(InvRow("CUC_INSURANCE")) & "');"">" & HighlightMatch(InvRow("CUC_NAME").ToString, sWord) & "</a></li>")
                 Next
             Else
                 For Each InvRow As DataRow In dt.Rows
@@ -152,7 +152,7 @@ Partial Public Class IP_IPAjaxRequest
                 sb.AppendLine("<Ul>")
             End If
             For Each InvRow As DataRow In ObjRoomtype.Rows
-                sb.AppendLine("<li><a href=""javascript:InsertEncounterType('" & JsArg(InvRow("ECC_DESC")) & "','" & JsArg(InvRow("EC_CODE")) & "','" & System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(Type)) & "');"">" & _
+                sb.AppendLine("<li><a href=""javascript:InsertEncounterType('" & JsArg(InvRow("ECC_DESC")) & "','" & JsArg(InvRow("EC_CODE")) & "','" & JsArg(Type) & "');"">" & _
                               HighlightMatch(InvRow("ECC_DESC").ToString, searchval) & "</a></li>")
             Next
             If ObjRoomtype.Rows.Count > 0 Then
