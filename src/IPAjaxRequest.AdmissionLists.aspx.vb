@@ -18,7 +18,6 @@ Partial Class IP_IPAjaxRequest
 #Region "IP_GetDoctor"
     Private Sub IP_GetDoctor(ByVal mhcode As String, ByVal searchval As String, Optional ByVal txtInput As String = "")
         Dim GenFun As New GenFunction
-        Dim _settingBLL As New SettingsBLL
         Dim ObjIPAdmissionBLL As New IPAdmissionBLL()
         Dim dt As New DataTable
         Dim sb As New Text.StringBuilder
@@ -47,7 +46,6 @@ Partial Class IP_IPAjaxRequest
 #Region "IP_GetSearchDoctor"
     Private Sub IP_GetSearchDoctor(ByVal mhcode As String, ByVal searchval As String)
         Dim GenFun As New GenFunction
-        Dim _settingBLL As New SettingsBLL
         Dim ObjIPAdmissionBLL As New IPAdmissionBLL()
         Dim dt As New DataTable
         Dim sb As New Text.StringBuilder
@@ -72,7 +70,6 @@ Partial Class IP_IPAjaxRequest
 #Region "IP_GetAdmissionType"
     Private Sub IP_GetAdmissionType(ByVal searchval As String)
         Dim GenFun As New GenFunction
-        Dim _settingBLL As New SettingsBLL
         Dim ObjIPAdmissionBLL As New IPAdmissionBLL()
         Dim dt As New DataTable
         Dim sb As New Text.StringBuilder
@@ -97,7 +94,6 @@ Partial Class IP_IPAjaxRequest
 #Region "IP_GetReasonForAdmissionType"
     Private Sub IP_GetReasonForAdmissionType(ByVal searchval As String)
         Dim GenFun As New GenFunction
-        Dim _settingBLL As New SettingsBLL
         Dim ObjIPAdmissionBLL As New IPAdmissionBLL()
         Dim dt As New DataTable
         Dim sb As New Text.StringBuilder
@@ -237,7 +233,6 @@ Optional ByVal scCode As String = "")
     End Sub
     Public Sub getprocategory(ByVal mhcode As String, ByVal seachval As String)
         Dim objinp As New IPHeadBLL
-        Dim code As String = ""
         Dim dt As New DataTable
         Dim sb As New Text.StringBuilder
         Try

@@ -16,11 +16,7 @@ Partial Class IP_IPAjaxRequest
     Inherits System.Web.UI.Page
 #Region "Functions"
     Public Sub RoomAlotmnt()
-        Dim objipHead As New IPHeadBLL
-        Dim ptno As String = ""
-
         Dim ds As New DataTable
-        Dim dscus As String = ""
         Dim sb As New System.Text.StringBuilder
         Dim fromdate, todate As DateTime
         Dim objalloted As New RoomAllotmentBLL

@@ -109,7 +109,6 @@ Partial Public Class IP_IPAjaxRequest
                         Case "O"
                             StatusClass = "occupied"
                             'Code for Check ByStander
-                            Dim flag As Boolean = False
                             ' An occupied bed becomes "Bystander" when any admission row on it has
                             ' Rmc_Occupby 'B'. ByStanderCounter feeds the summary panel, because
                             ' bystander is not a BDC_OCCUP value that Select could count.
@@ -129,7 +128,6 @@ Partial Public Class IP_IPAjaxRequest
                         ' StatusClass stays empty.
                         Case Else
                             StatusClass = ""
-                            Dim flag As Boolean = False
                             Dim drs As DataRow() = DtIPDetails.[Select]("BD_CODE='" & dr("BD_CODE") & "' And Rmc_Occupby = 'B' ")
                             If drs.Count > 0 Then
                                 StatusClass = "Bystander"
@@ -205,7 +203,7 @@ Partial Public Class IP_IPAjaxRequest
                 ' The element id is bed number and occupant number joined by "_", with spaces
                 ' removed. For example, "A 12" with occupant 1 gives "A12_1".
                 If dr("BDN_OCCNO").ToString() <> "" Then
-                    BedId = (dr("BDC_NO") + "_" + dr("BDN_OCCNO").ToString()).ToString()
+                    BedId = dr("BDC_NO") + "_" + dr("BDN_OCCNO").ToString()
                 End If
                 BedId = BedId.Replace(" ", "")
                 Dim BedCd As String = dr("BD_CODE")
@@ -227,7 +225,6 @@ Partial Public Class IP_IPAjaxRequest
                 ' Every admission row on the bed is written as a hidden PatDetails line, not just
                 ' the first patient.
                 If DtIPDetails.Select("BD_CODE='" & dr("BD_CODE") & "'").Count > 0 Then
-                    PatientInBed = New DataTable
                     PatientInBed = DtIPDetails.Select("BD_CODE='" & dr("BD_CODE") & "'").CopyToDataTable
                     For Each drw As DataRow In PatientInBed.Rows
                         strBuilder.AppendLine("<div class='PatDetails' style='display:none' >" & Server.HtmlEncode(Convert.ToString(drw("PT_NO"))) & "   " & Server.HtmlEncode(Convert.ToString(drw("PTNAME"))) & "</div>")
@@ -248,7 +245,6 @@ Partial Public Class IP_IPAjaxRequest
             If NSDesc <> "" Then strBuilder.AppendLine("</div>")
             strBuilder.AppendLine("</div>")
             strBuilder.AppendLine("</div>")
-            Dim StatusRight As String = ""
             strBuilder.AppendLine("   <div id='DivRightSummary' class='LGShadow'>                  ")
             strBuilder.AppendLine(" " & vbTab & "<h1 style='margin-top: 0px;'>Summary Information</h1>             ")
             strBuilder.AppendLine("      <!-- Summary Values and Notes -->                               ")

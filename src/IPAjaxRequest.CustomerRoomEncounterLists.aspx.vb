@@ -64,7 +64,6 @@ Partial Public Class IP_IPAjaxRequest
 
     Private Sub IP_GetRoomTypeForIPBooking(ByVal searchval As String)
         Dim GenFun As New GenFunction
-        Dim ObjSettingsBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim ObjIPAdmissionBLL As New Cylaza.Mediware.CAS.Domain.IPAdmissionBLL
         Dim ObjRoomtype As New DataTable
         Dim sb As New StringBuilder
@@ -105,12 +104,10 @@ Partial Public Class IP_IPAjaxRequest
 
     Private Sub IP_GetRoomTypeBS(ByVal rccode As String, ByVal mhcode As String, Optional ByVal ptno As String = "", Optional ByVal blockedstats As String = "", Optional ByVal bookedroomtype As String = "", Optional ByVal nscode As String = "", Optional ByVal searchval As String = "", Optional ByVal Mode As String = "", Optional ByVal SharedRoomType As String = "")
         Dim GenFun As New GenFunction
-        Dim ObjSettingsBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim ObjIPAdmissionBLL As New Cylaza.Mediware.CAS.Domain.IPAdmissionBLL
         Dim ObjRoomtype As New DataTable
         Dim sb As New StringBuilder
         Dim bdry_id As String
-        Dim str As String = ""
         bdry_id = ""
         Try
             If SharedRoomType <> "" Then
@@ -142,7 +139,6 @@ Partial Public Class IP_IPAjaxRequest
 
     Private Sub IP_GetEncounterType(ByVal Type As String, ByVal searchval As String, Optional ByVal Emergency As String = "N")
         Dim GenFun As New GenFunction
-        Dim ObjSettingsBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim ObjIPAdmissionBLL As New Cylaza.Mediware.CAS.Domain.IPAdmissionBLL
         Dim ObjRoomtype As New DataTable
         Dim sb As New StringBuilder

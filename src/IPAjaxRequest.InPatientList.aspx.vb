@@ -23,16 +23,11 @@ Partial Class IP_IPAjaxRequest
         Dim GenFun = New GenFunction()
         Dim ipAdmissionBLL As IPAdmissionBLL = New IPAdmissionBLL()
         Dim IpListDT As DataTable
-        Dim dtIpOutList = New DataTable()
-        Dim appoinmentBll = New AppointmentBLL()
-        Dim appoinmentDT As DataTable = New DataTable()
         Dim str As StringBuilder = New StringBuilder
         Dim i As Int32 = 0
         Dim fromdate As DateTime
         Dim Settings As New SettingsBLL()
         Dim HospitalSettingsDto As New HospitalSettingsDto()
-        Dim referenceBLL As New ReferenceBLL
-        Dim invBL As New InvestigationBLL()
         Dim mlc As String = ""
 
         Try
@@ -294,8 +289,6 @@ Partial Class IP_IPAjaxRequest
             str.AppendLine("</table>")
             str.AppendLine("    </div>")
             str.AppendLine(" </div>")
-            Dim txtOutGoingMain As String
-            txtOutGoingMain = ""
 
             str.AppendLine("         <div id='DivRightSummary' style='' class='LGShadow'>                  ")
             str.AppendLine(" 	<h1 style='margin-top: 0px;'>Summary Information</h1>             ")

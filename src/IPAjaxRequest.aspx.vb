@@ -13,8 +13,6 @@ Partial Public Class IP_IPAjaxRequest
 
     Protected Sub Page_Load(sender As Object, e As EventArgs) Handles Me.Load
 
-        Dim oGeneral As New GenFunction
-        Dim st As String = "", st1 As String = "", st2 As String = "", st3 As String = ""
         ' Len of a missing session value is 0, so an absent key and an empty user code both count
         ' as an expired session.
         If Len(Session("UserCode")) <= 0 Then

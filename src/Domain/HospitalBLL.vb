@@ -35,14 +35,4 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataAccess.CodeList("REL", sWord, "RELATIONCODE", "RELATIONSHIP")
         End Function
     End Class
-
-    ' The in-patient list constructs these three and calls nothing on them.
-    Public Class AppointmentBLL
-    End Class
-
-    Public Class ReferenceBLL
-    End Class
-
-    Public Class InvestigationBLL
-    End Class
 End Namespace
