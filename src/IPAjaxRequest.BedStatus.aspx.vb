@@ -112,7 +112,7 @@ Partial Public Class IP_IPAjaxRequest
                             ' An occupied bed becomes "Bystander" when any admission row on it has
                             ' Rmc_Occupby 'B'. ByStanderCounter feeds the summary panel, because
                             ' bystander is not a BDC_OCCUP value that Select could count.
-                            Dim drs As DataRow() = DtIPDetails.[Select]("BD_CODE='" & dr("BD_CODE") & "' And Rmc_Occupby = 'B' ")
+                            Dim drs As DataRow() = DtIPDetails.Select("BD_CODE='" & dr("BD_CODE") & "' And Rmc_Occupby = 'B' ")
                             If drs.Count > 0 Then
                                 StatusClass = "Bystander"
                                 ByStanderCounter = ByStanderCounter + 1
@@ -128,7 +128,7 @@ Partial Public Class IP_IPAjaxRequest
                         ' StatusClass stays empty.
                         Case Else
                             StatusClass = ""
-                            Dim drs As DataRow() = DtIPDetails.[Select]("BD_CODE='" & dr("BD_CODE") & "' And Rmc_Occupby = 'B' ")
+                            Dim drs As DataRow() = DtIPDetails.Select("BD_CODE='" & dr("BD_CODE") & "' And Rmc_Occupby = 'B' ")
                             If drs.Count > 0 Then
                                 StatusClass = "Bystander"
                                 ByStanderCounter = ByStanderCounter + 1
@@ -185,7 +185,7 @@ Partial Public Class IP_IPAjaxRequest
                 ' the first matching admission row. Any other non-zero occupant number shows "MP"
                 ' instead of a sex.
                 If dr("BDN_OCCNO") = "1" Then
-                    Dim drs As DataRow() = DtIPDetails.[Select]("BD_CODE='" & dr("BD_CODE") & "'")
+                    Dim drs As DataRow() = DtIPDetails.Select("BD_CODE='" & dr("BD_CODE") & "'")
                     If drs.Count > 0 Then
                         Patsex = drs(0)("PTC_SEX")
                         PatNo = drs(0)("PT_NO")

@@ -176,8 +176,7 @@ Partial Class IP_IPAjaxRequest
                     mlc = mlc & "<img src='../Img/user3.png' title='Customer: " & HttpUtility.HtmlEncode(row("CuC_name").ToString()) & "' alt='alert img' style='width:'16px'/>"
                 End If
 
-                ' The count is parsed from its string form, so any numeric column type works.
-                If Not IsDBNull(row("SurgeryReqcount")) AndAlso CDbl(row("SurgeryReqcount").ToString()) > 0 Then
+                If Not IsDBNull(row("SurgeryReqcount")) AndAlso CDbl(row("SurgeryReqcount")) > 0 Then
                     mlc = mlc & "<img src='../Img/SurgeryRequest.png' title='Surgery Request' data-SURREQ='Y'>"
                 End If
                 If Not IsDBNull(row("Ipc_Mlc")) AndAlso row("Ipc_Mlc").ToString() = "Y" Then
