@@ -248,61 +248,61 @@ Partial Public Class IP_IPAjaxRequest
             strBuilder.AppendLine("   <div id='DivRightSummary' class='LGShadow'>                  ")
             strBuilder.AppendLine(" " & vbTab & "<h1 style='margin-top: 0px;'>Summary Information</h1>             ")
             strBuilder.AppendLine("      <!-- Summary Values and Notes -->                               ")
-            Dim occupiedcount As Integer
+            Dim SummaryCount As Integer
             ' "Beds Occupied" counts both 'O' and 'M', so the Multiple Occupancy figure is a
             ' subset of it. All Select counts cover the filtered result, not the whole ward.
-            occupiedcount = DtBedStatusDetails.Select("[BDC_OCCUP]in ('O','M')").Count
+            SummaryCount = DtBedStatusDetails.Select("[BDC_OCCUP]in ('O','M')").Count
             strBuilder.AppendLine("  <div style='height:90%; overflow-y:auto;'>   <div class='SummaryMain'>                                        ")
-            strBuilder.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & occupiedcount & "</div>")
+            strBuilder.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & SummaryCount & "</div>")
             strBuilder.AppendLine("         <div class='SummaryNote'>Beds Occupied</div>          ")
             strBuilder.AppendLine("     </div>")
-            occupiedcount = DtBedStatusDetails.Select("[BDC_OCCUP]in ('M')").Count
+            SummaryCount = DtBedStatusDetails.Select("[BDC_OCCUP]in ('M')").Count
             strBuilder.AppendLine("     <div class='SummaryMain'>                                        ")
-            strBuilder.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & occupiedcount & "</div>")
+            strBuilder.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & SummaryCount & "</div>")
             strBuilder.AppendLine("         <div class='SummaryNote'>Multiple Occupancy</div>          ")
             strBuilder.AppendLine("     </div>")
-            occupiedcount = DtBedStatusDetails.Select("[BDC_OCCUP]in ('T')").Count
+            SummaryCount = DtBedStatusDetails.Select("[BDC_OCCUP]in ('T')").Count
             strBuilder.AppendLine("     <div class='SummaryMain'>                                        ")
-            strBuilder.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & occupiedcount & "</div>")
+            strBuilder.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & SummaryCount & "</div>")
             strBuilder.AppendLine("         <div class='SummaryNote'>Discharged</div>          ")
             strBuilder.AppendLine("     </div>")
-            occupiedcount = DtBedStatusDetails.Select("[BDC_OCCUP]in ('N')").Count
+            SummaryCount = DtBedStatusDetails.Select("[BDC_OCCUP]in ('N')").Count
             strBuilder.AppendLine("     <div class='SummaryMain'>                                        ")
-            strBuilder.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & occupiedcount & "</div>")
+            strBuilder.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & SummaryCount & "</div>")
             strBuilder.AppendLine("         <div class='SummaryNote'>Not Ready</div>          ")
             strBuilder.AppendLine("     </div>")
 
-            occupiedcount = DtBedStatusDetails.Select("[BDC_OCCUP]in ('F')").Count
+            SummaryCount = DtBedStatusDetails.Select("[BDC_OCCUP]in ('F')").Count
             strBuilder.AppendLine("     <div class='SummaryMain'>                                        ")
-            strBuilder.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & occupiedcount & "</div>")
+            strBuilder.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & SummaryCount & "</div>")
             strBuilder.AppendLine("         <div class='SummaryNote'>Fumigation</div>          ")
             strBuilder.AppendLine("     </div>")
-            occupiedcount = DtBedStatusDetails.Select("[BDC_OCCUP]in ('R')").Count
+            SummaryCount = DtBedStatusDetails.Select("[BDC_OCCUP]in ('R')").Count
             strBuilder.AppendLine("     <div class='SummaryMain'>                                        ")
-            strBuilder.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & occupiedcount & "</div>")
+            strBuilder.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & SummaryCount & "</div>")
             strBuilder.AppendLine("         <div class='SummaryNote'>Renovation</div>          ")
             strBuilder.AppendLine("     </div>")
-            occupiedcount = DtBedStatusDetails.Select("[BDC_OCCUP]in ('A')").Count
+            SummaryCount = DtBedStatusDetails.Select("[BDC_OCCUP]in ('A')").Count
             strBuilder.AppendLine("     <div class='SummaryMain'>                                        ")
-            strBuilder.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & occupiedcount & "</div>")
+            strBuilder.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & SummaryCount & "</div>")
             strBuilder.AppendLine("         <div class='SummaryNote'>Available</div>          ")
             strBuilder.AppendLine("     </div>")
-            occupiedcount = DtBedStatusDetails.Select("[BDC_OCCUP]in ('B')").Count
+            SummaryCount = DtBedStatusDetails.Select("[BDC_OCCUP]in ('B')").Count
             strBuilder.AppendLine("     <div class='SummaryMain'>                                        ")
-            strBuilder.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & occupiedcount & "</div>")
+            strBuilder.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & SummaryCount & "</div>")
             strBuilder.AppendLine("         <div class='SummaryNote'>Blocking</div>          ")
             strBuilder.AppendLine("     </div>")
 
-            occupiedcount = DtBedStatusDetails.Select("[BDC_VIPBED]in ('Y')").Count
+            SummaryCount = DtBedStatusDetails.Select("[BDC_VIPBED]in ('Y')").Count
             strBuilder.AppendLine("     <div class='SummaryMain'>                                        ")
-            strBuilder.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & occupiedcount & "</div>")
+            strBuilder.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & SummaryCount & "</div>")
             strBuilder.AppendLine("         <div class='SummaryNote'>VIP</div>          ")
             strBuilder.AppendLine("     </div>")
 
             'Code for Check ByStander
-            occupiedcount = ByStanderCounter
+            SummaryCount = ByStanderCounter
             strBuilder.AppendLine("     <div class='SummaryMain'>                                        ")
-            strBuilder.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & occupiedcount & "</div>")
+            strBuilder.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & SummaryCount & "</div>")
             strBuilder.AppendLine("         <div class='SummaryNote'>Bystander</div>          ")
             strBuilder.AppendLine("     </div></div>")
             strBuilder.AppendLine("     </div>")

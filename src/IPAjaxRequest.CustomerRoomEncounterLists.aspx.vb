@@ -140,18 +140,18 @@ Partial Public Class IP_IPAjaxRequest
     Private Sub IP_GetEncounterType(ByVal Type As String, ByVal searchval As String, Optional ByVal Emergency As String = "N")
         Dim GenFun As New GenFunction
         Dim ObjIPAdmissionBLL As New Cylaza.Mediware.CAS.Domain.IPAdmissionBLL
-        Dim ObjRoomtype As New DataTable
+        Dim ObjEncounterType As New DataTable
         Dim sb As New StringBuilder
         Try
-            ObjRoomtype = ObjIPAdmissionBLL.GetEncounterType(Type, searchval, Emergency)
-            If ObjRoomtype.Rows.Count > 0 Then
+            ObjEncounterType = ObjIPAdmissionBLL.GetEncounterType(Type, searchval, Emergency)
+            If ObjEncounterType.Rows.Count > 0 Then
                 sb.AppendLine("<Ul>")
             End If
-            For Each InvRow As DataRow In ObjRoomtype.Rows
+            For Each InvRow As DataRow In ObjEncounterType.Rows
                 sb.AppendLine("<li><a href=""javascript:InsertEncounterType('" & JsArg(InvRow("ECC_DESC")) & "','" & JsArg(InvRow("EC_CODE")) & "','" & JsArg(Type) & "');"">" & _
                               HighlightMatch(InvRow("ECC_DESC").ToString, searchval) & "</a></li>")
             Next
-            If ObjRoomtype.Rows.Count > 0 Then
+            If ObjEncounterType.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
             End If
             Response.Write(sb.ToString())

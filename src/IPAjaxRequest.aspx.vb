@@ -196,10 +196,10 @@ Partial Public Class IP_IPAjaxRequest
                 End Select
 
             Catch ex As Exception
-                Dim oGotoFunction As New GenFunction()
+                Dim oGenFunction As New GenFunction()
                 ' The exception is logged here and not rethrown, so the caller sees no error text.
                 ' The log entry carries this method's name, the message and the raw URL.
-                oGotoFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " + ex.Message + " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+                oGenFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " + ex.Message + " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
             End Try
         End If
 
