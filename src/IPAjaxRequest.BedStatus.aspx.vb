@@ -179,7 +179,6 @@ Partial Public Class IP_IPAjaxRequest
                 Dim IPNo = ""
                 Dim DocCode = ""
                 Dim AdmitDate = ""
-                Dim PatAge = ""
                 Dim otherInfo As String = ""
                 ' Only occupant number "1" gets patient data attributes and a tooltip, taken from
                 ' the first matching admission row. Any other non-zero occupant number shows "MP"
